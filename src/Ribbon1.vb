@@ -129,6 +129,37 @@ Partial Public Class Ribbon1
 
     End Sub
 
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles Button1.Click
+        Dim i As Integer
+        Try
+
+            '計算開始
+            Call ResetSt()
+            Call IniSet()
+            Call InData1()
+            For i = 1 To 3
+                Call InData2(i)
+            Next
+            For i = 1 To 3
+                Call Slab_Cal(i)
+            Next
+            ' On any error the NG marks that OutCellErr left are the answer: no results and no
+            ' drawing.
+            If iErr = 0 Then
+                ' The drawings stand side by side below the result rows, from row iRowCal down,
+                ' each 40 mm wider than its 1000 mm strip at the drawing scale.
+                Call AutoScale()
+                For i = 1 To 3
+                    Call Slab_Out(i)
+                    Call Slab_Dwg(i, 15 + (i - 1) * (1000 / Scale(1) + 40), -(Globals.Sheet1.Cells(iRowCal, 1).Top * Dtpp + 12))
+                Next
+            End If
+        Catch ex As Exception
+            ' Any exception from the calculation is shown to the user instead of reaching Excel.
+            MessageBox.Show("予期しないエラーが発生しました。" & "[" & ex.Message & "]")
+        End Try
+    End Sub
+
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As Microsoft.Office.Tools.Ribbon.RibbonControlEventArgs) Handles Button2.Click
         Try
 
@@ -1543,6 +1574,38 @@ Partial Public Class Ribbon1
 
 #End Region
 
+
+#Region "シートのリセット"
+    ''' <summary>
+    ''' Clears from Sheet1 what a run writes: OutCellErr's NG marks and messages and the red font
+    ''' of the marked input cells, the D22 notes, the run date and time, the results, and every
+    ''' shape. The inputs stay.
+    ''' </summary>
+    Private Sub ResetSt()
+        Dim i, j As Integer, sht As Excel.Worksheet
+
+        Globals.Sheet1.Select()
+        sht = Globals.ThisWorkbook.Application.ActiveSheet
+        For i = 1 To 48
+            For j = 4 To 13
+                ' Marks and messages in F–G of rows 1–12 and L–M of the section rows (L22/L23
+                ' also hold the D22 notes) and the results in H28:J48 are cleared. The input
+                ' cells (colours E6:E8, scale and text height D12:E12, sections H16:J27) keep
+                ' their values and lose the red font.
+                If (i <= 12 And (j = 6 Or j = 7)) Or (i >= 16 And i <= 27 And j >= 12) Or (i >= 28 And j >= 8 And j <= 10) Then
+                    sht.Cells(i, j).Value = ""
+                    sht.Cells(i, j).Font.Color = RGB(0, 0, 0)
+                ElseIf (i >= 6 And i <= 8 And j = 5) Or (i = 12 And j <= 5) Or (i >= 16 And j >= 8 And j <= 10) Then
+                    sht.Cells(i, j).Font.Color = RGB(0, 0, 0)
+                End If
+            Next
+        Next
+        sht.Cells(2, 11).Value = "" : sht.Cells(2, 12).Value = ""
+        For i = sht.Shapes.Count To 1 Step -1
+            sht.Shapes.Item(i).Delete()
+        Next
+    End Sub
+#End Region
 
 #Region "エラー表示用"
 

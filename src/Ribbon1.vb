@@ -146,8 +146,8 @@ Partial Public Class Ribbon1
             ' On any error the NG marks that OutCellErr left are the answer: no results and no
             ' drawing.
             If iErr = 0 Then
-                ' The drawings stand side by side below the result rows, from row iRowCal down,
-                ' each 40 mm wider than its 1000 mm strip at the drawing scale.
+                ' The drawings stand side by side below the result rows (from row iRowCal), a
+                ' strip's width at the drawing scale plus 40 mm apart.
                 Call AutoScale()
                 For i = 1 To 3
                     Call Slab_Out(i)

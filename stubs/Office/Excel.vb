@@ -63,7 +63,7 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Class Range
         ''' <summary>Every row has the standard height of 15 points.</summary>
-        Public Const RowHeight As Double = 15
+        Private Const RowHeight As Double = 15
 
         Public Property Value As Object
         Public ReadOnly Property Font As New Font

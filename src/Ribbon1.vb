@@ -915,6 +915,7 @@ Partial Public Class Ribbon1
         mne = Int(1000 / vPt(i))
         mpe = (1000 - mne * vPt(i)) / 2
         mpet = mpe / Scale(1) / Dtpp
+        ReDim Preserve mXa(41 + mnc + mne), mYa(41 + mnc + mne)
 
 
         ' Colour 1 is for the tension bars, 2 for the compression bars and 3 for the outline and
@@ -949,9 +950,8 @@ Partial Public Class Ribbon1
             mXa(16) = mXa(15)
             mYa(16) = mYa(1) + vd(i) / Scale(1) / Dtpp
 
-            ' Compression bars fill mXa(21 .. 21 + mnc), which stays below the tension slots at 41
-            ' only while mnc ≤ 19, i.e. pitch above 50 mm. Tension bars use 41 .. 41 + mne and fit
-            ' in the 60-element array only under the same limit.
+            ' Compression bars fill mXa(21 .. 21 + mnc); the tension bars follow at 41 + mnc ..
+            ' 41 + mnc + mne, so the two never share a slot whatever the pitches.
             mXa(21) = mXa(1) + mpit
             mYa(21) = mYa(14)
             For j = 1 To mnc
@@ -960,11 +960,11 @@ Partial Public Class Ribbon1
 
             Next
 
-            mXa(41) = mXa(1) + mpet
-            mYa(41) = mYa(16)
+            mXa(41 + mnc) = mXa(1) + mpet
+            mYa(41 + mnc) = mYa(16)
             For j = 1 To mne
-                mXa(41 + j) = mXa(41) + j * vPt(i) / Scale(1) / Dtpp
-                mYa(41 + j) = mYa(16)
+                mXa(41 + mnc + j) = mXa(41 + mnc) + j * vPt(i) / Scale(1) / Dtpp
+                mYa(41 + mnc + j) = mYa(16)
             Next
 
             With sht.Shapes.AddShape(Microsoft.Office.Core.MsoAutoShapeType.msoShapeRectangle, mXa(1), mYa(1), mWs, mDct)
@@ -989,7 +989,7 @@ Partial Public Class Ribbon1
             mDc = vDt(i) / Scale(1) / Dtpp
             For j = 1 To (mne + 1)
                 With sht.Shapes.AddShape(Microsoft.Office.Core.MsoAutoShapeType.msoShapeOval,
-                                         mXa(40 + j) - mDc / 2, mYa(40 + j) - mDc / 2, mDc, mDc)
+                                         mXa(40 + mnc + j) - mDc / 2, mYa(40 + mnc + j) - mDc / 2, mDc, mDc)
                     .Line.Weight = 1
                     .Line.ForeColor.RGB = RGB(mR1, mG1, mB1)
                     .Fill.Visible = Microsoft.Office.Core.MsoTriState.msoTrue
@@ -1050,7 +1050,7 @@ Partial Public Class Ribbon1
                 .ForeColor.RGB = RGB(mR, mG, mB)
             End With
 
-            With sht.Shapes.AddLine(mXa(41), mYa(41), mXa(16), mYa(16)).Line
+            With sht.Shapes.AddLine(mXa(41 + mnc), mYa(41 + mnc), mXa(16), mYa(16)).Line
                 .Weight = 0.1
                 .ForeColor.RGB = RGB(mR, mG, mB)
             End With
@@ -1141,11 +1141,11 @@ Partial Public Class Ribbon1
                 mYa(21 + j) = mYa(14)
             Next
 
-            mXa(41) = mXa(1) + mpet
-            mYa(41) = mYa(16)
+            mXa(41 + mnc) = mXa(1) + mpet
+            mYa(41 + mnc) = mYa(16)
             For j = 1 To mne
-                mXa(41 + j) = mXa(41) + j * vPt(i) / Scale(1) / Dtpp
-                mYa(41 + j) = mYa(16)
+                mXa(41 + mnc + j) = mXa(41 + mnc) + j * vPt(i) / Scale(1) / Dtpp
+                mYa(41 + mnc + j) = mYa(16)
             Next
 
             With sht.Shapes.AddShape(Microsoft.Office.Core.MsoAutoShapeType.msoShapeRectangle,
@@ -1169,7 +1169,7 @@ Partial Public Class Ribbon1
 
             mDc = vDt(i) / Scale(1) / Dtpp
             For j = 1 To (mne + 1)
-                With sht.Shapes.AddShape(Microsoft.Office.Core.MsoAutoShapeType.msoShapeOval, (mXa(40 + j) - mDc / 2), (mYa(40 + j) - mDc / 2), mDc, mDc)
+                With sht.Shapes.AddShape(Microsoft.Office.Core.MsoAutoShapeType.msoShapeOval, (mXa(40 + mnc + j) - mDc / 2), (mYa(40 + mnc + j) - mDc / 2), mDc, mDc)
                     .Line.Weight = 1
                     .Line.ForeColor.RGB = RGB(mR1, mG1, mB1)
                     .Fill.Visible = Microsoft.Office.Core.MsoTriState.msoTrue
@@ -1230,7 +1230,7 @@ Partial Public Class Ribbon1
                 .ForeColor.RGB = RGB(mR, mG, mB)
             End With
 
-            With sht.Shapes.AddLine(mXa(41 + mne), mYa(41 + mne), mXa(16), mYa(16)).Line
+            With sht.Shapes.AddLine(mXa(41 + mnc + mne), mYa(41 + mnc + mne), mXa(16), mYa(16)).Line
                 .Weight = 0.1
                 .ForeColor.RGB = RGB(mR, mG, mB)
             End With

@@ -97,6 +97,14 @@ Public Class RibbonTests
         Dim second As Integer = shapes.IndexOf(rectangles(1))
         Assert.True(shapes.Take(second).Max(Function(s) Math.Max(s.Left, s.Left + s.Width)) <
                     shapes.Skip(second).Min(Function(s) Math.Min(s.Left, s.Left + s.Width)))
+
+        ' Pitches of 50 mm and less, which only fail the detail checks: 26 compression bars at 40
+        ' and 21 tension bars at 50, each bar in a place of its own.
+        book.Set("H24=40", "I24=40", "H25=50", "I25=50")
+        book.Click("計算開始")
+        Dim ovals = book.Shapes().Where(Function(s) s.AutoShapeType = MsoAutoShapeType.msoShapeOval).ToList()
+        Assert.Equal(52, ovals.Where(Function(s) s.Fill.ForeColor.RGB = RGB(0, 0, 190)).Select(Function(s) s.Left).Distinct().Count())
+        Assert.Equal(42, ovals.Where(Function(s) s.Fill.ForeColor.RGB = RGB(0, 190, 0)).Select(Function(s) s.Left).Distinct().Count())
     End Sub
 
     <Theory>

@@ -17,7 +17,7 @@ Partial Public Class Ribbon1
     Private iErr, iBug, iLicense As Integer
     ''' <summary>
     ''' Ten rows (0 to 9) of 47 two-character codes. Entry k in a row pairs with character k of the
-    ''' 47-symbol alphabet used by FMont and FRivi. Row 0 of the second index is unused.
+    ''' 47-symbol alphabet used by FMont and FRivi. Entry 0 of each row is unused.
     ''' </summary>
     Private Mark(9, 47) As String
     Private NumaAlphb(47) As String
